@@ -27,88 +27,69 @@ Public Class itemtop
 End Class
 
 ''' <summary>
-''' ANL and INS readings.
+''' A store of one kind of row. TDepo is the store itself, so that each store holds its own list.
 ''' </summary>
-Public Class AllData
-    Public Shared All As IList(Of itemslist) = New List(Of itemslist)
+Public Class itemdepo(Of TDepo, T As {itemslist, New})
+    Protected Shared ReadOnly Liste As New List(Of T)
 
     Public Shared Sub ItemEkle(ByVal Tarih As Date, ByVal Saat As TimeSpan, ByVal Dizi As ArrayList, ByVal Yilay As Date, ByVal Yil As Date)
-        All.Add(New itemslist With {.Tarih = Tarih, .Saat = Saat, .Dizi = Dizi, .Yilay = Yilay, .Yil = Yil})
+        Liste.Add(New T With {.Tarih = Tarih, .Saat = Saat, .Dizi = Dizi, .Yilay = Yilay, .Yil = Yil})
     End Sub
 
     Public Shared Sub itemtumsil()
-        All.Clear()
+        Liste.Clear()
     End Sub
+End Class
+
+''' <summary>
+''' ANL and INS readings.
+''' </summary>
+Public Class AllData
+    Inherits itemdepo(Of AllData, itemslist)
+    Public Shared All As IList(Of itemslist) = Liste
 End Class
 
 ''' <summary>
 ''' MIN rows.
 ''' </summary>
 Public Class AllMinData
-    Public Shared AllMin As IList(Of itemmin) = New List(Of itemmin)
-
-    Public Shared Sub ItemEkle(ByVal Tarih As Date, ByVal Saat As TimeSpan, ByVal Dizi As ArrayList, ByVal Yilay As Date, ByVal Yil As Date)
-        AllMin.Add(New itemmin With {.Tarih = Tarih, .Saat = Saat, .Dizi = Dizi, .Yilay = Yilay, .Yil = Yil})
-    End Sub
-
-    Public Shared Sub itemtumsil()
-        AllMin.Clear()
-    End Sub
+    Inherits itemdepo(Of AllMinData, itemmin)
+    Public Shared AllMin As IList(Of itemmin) = Liste
 End Class
 
 ''' <summary>
 ''' MAX rows.
 ''' </summary>
 Public Class AllMaxData
-    Public Shared AllMax As IList(Of itemmax) = New List(Of itemmax)
-
-    Public Shared Sub ItemEkle(ByVal Tarih As Date, ByVal Saat As TimeSpan, ByVal Dizi As ArrayList, ByVal Yilay As Date, ByVal Yil As Date)
-        AllMax.Add(New itemmax With {.Tarih = Tarih, .Saat = Saat, .Dizi = Dizi, .Yilay = Yilay, .Yil = Yil})
-    End Sub
-
-    Public Shared Sub itemtumsil()
-        AllMax.Clear()
-    End Sub
+    Inherits itemdepo(Of AllMaxData, itemmax)
+    Public Shared AllMax As IList(Of itemmax) = Liste
 End Class
 
 ''' <summary>
 ''' ORT and AVG daily averages.
 ''' </summary>
 Public Class AllOrtData
-    Public Shared AllOrt As IList(Of itemort) = New List(Of itemort)
-
-    Public Shared Sub ItemEkle(ByVal Tarih As Date, ByVal Saat As TimeSpan, ByVal Dizi As ArrayList, ByVal Yilay As Date, ByVal Yil As Date)
-        AllOrt.Add(New itemort With {.Tarih = Tarih, .Saat = Saat, .Dizi = Dizi, .Yilay = Yilay, .Yil = Yil})
-    End Sub
-
-    Public Shared Sub itemtumsil()
-        AllOrt.Clear()
-    End Sub
+    Inherits itemdepo(Of AllOrtData, itemort)
+    Public Shared AllOrt As IList(Of itemort) = Liste
 End Class
 
 ''' <summary>
 ''' TOP and TOT totals.
 ''' </summary>
 Public Class AllTopData
-    Public Shared AllTop As IList(Of itemtop) = New List(Of itemtop)
-
-    Public Shared Sub ItemEkle(ByVal Tarih As Date, ByVal Saat As TimeSpan, ByVal Dizi As ArrayList, ByVal Yilay As Date, ByVal Yil As Date)
-        AllTop.Add(New itemtop With {.Tarih = Tarih, .Saat = Saat, .Dizi = Dizi, .Yilay = Yilay, .Yil = Yil})
-    End Sub
+    Inherits itemdepo(Of AllTopData, itemtop)
+    Public Shared AllTop As IList(Of itemtop) = Liste
 End Class
 
 ''' <summary>
 ''' One year's monthly means, one item per month.
 ''' </summary>
 Public Class AveOrtData
-    Public Shared AveOrt As IList(Of itemort) = New List(Of itemort)
+    Inherits itemdepo(Of AveOrtData, itemort)
+    Public Shared AveOrt As IList(Of itemort) = Liste
 
-    Public Shared Sub ItemEkle(ByVal Dizi As ArrayList, ByVal Yilay As Date, ByVal Yil As Date)
-        AveOrt.Add(New itemort With {.Dizi = Dizi, .Yilay = Yilay, .Yil = Yil})
-    End Sub
-
-    Public Shared Sub itemtumsil()
-        AveOrt.Clear()
+    Public Overloads Shared Sub ItemEkle(ByVal Dizi As ArrayList, ByVal Yilay As Date, ByVal Yil As Date)
+        Liste.Add(New itemort With {.Dizi = Dizi, .Yilay = Yilay, .Yil = Yil})
     End Sub
 End Class
 
@@ -116,82 +97,74 @@ End Class
 ''' One year's monthly sums, one item per month.
 ''' </summary>
 Public Class SumTopData
-    Public Shared SumTop As IList(Of itemtop) = New List(Of itemtop)
+    Inherits itemdepo(Of SumTopData, itemtop)
+    Public Shared SumTop As IList(Of itemtop) = Liste
 
-    Public Shared Sub ItemEkle(ByVal Dizi As ArrayList, ByVal Yilay As Date, ByVal Yil As Date)
-        SumTop.Add(New itemtop With {.Dizi = Dizi, .Yilay = Yilay, .Yil = Yil})
+    Public Overloads Shared Sub ItemEkle(ByVal Dizi As ArrayList, ByVal Yilay As Date, ByVal Yil As Date)
+        Liste.Add(New itemtop With {.Dizi = Dizi, .Yilay = Yilay, .Yil = Yil})
+    End Sub
+End Class
+
+''' <summary>
+''' Items alike when their key date is the same, for Distinct.
+''' </summary>
+Public Class itemcomparer(Of T As itemslist)
+    Implements IEqualityComparer(Of T)
+    Private ReadOnly _anahtar As Func(Of T, Date)
+
+    Public Sub New(ByVal anahtar As Func(Of T, Date))
+        _anahtar = anahtar
     End Sub
 
-    Public Shared Sub itemtumsil()
-        SumTop.Clear()
-    End Sub
+    Public Overloads Function Equals(ByVal x As T, ByVal y As T) As Boolean Implements IEqualityComparer(Of T).Equals
+        Return _anahtar(x) = _anahtar(y)
+    End Function
+
+    Public Overloads Function GetHashCode(ByVal obj As T) As Integer Implements IEqualityComparer(Of T).GetHashCode
+        Return _anahtar(obj).GetHashCode()
+    End Function
 End Class
 
 ''' <summary>
 ''' Same Tarih: one item per day.
 ''' </summary>
 Public Class allcomparer
-    Implements IEqualityComparer(Of itemslist)
-
-    Public Overloads Function Equals(ByVal x As itemslist, ByVal y As itemslist) As Boolean Implements IEqualityComparer(Of itemslist).Equals
-        Return x.Tarih = y.Tarih
-    End Function
-
-    Public Overloads Function GetHashCode(ByVal obj As itemslist) As Integer Implements IEqualityComparer(Of itemslist).GetHashCode
-        Return obj.Tarih.GetHashCode()
-    End Function
+    Inherits itemcomparer(Of itemslist)
+    Public Sub New()
+        MyBase.New(Function(x) x.Tarih)
+    End Sub
 End Class
 
 ''' <summary>
 ''' Same Yilay: one item per month.
 ''' </summary>
 Public Class ortcompareryilay
-    Implements IEqualityComparer(Of itemort)
+    Inherits itemcomparer(Of itemort)
+    Public Sub New()
+        MyBase.New(Function(x) x.Yilay)
+    End Sub
+End Class
 
-    Public Overloads Function Equals(ByVal x As itemort, ByVal y As itemort) As Boolean Implements IEqualityComparer(Of itemort).Equals
-        Return x.Yilay = y.Yilay
-    End Function
-
-    Public Overloads Function GetHashCode(ByVal obj As itemort) As Integer Implements IEqualityComparer(Of itemort).GetHashCode
-        Return obj.Yilay.GetHashCode()
-    End Function
+Public Class topcompareryilay
+    Inherits itemcomparer(Of itemtop)
+    Public Sub New()
+        MyBase.New(Function(x) x.Yilay)
+    End Sub
 End Class
 
 ''' <summary>
 ''' Same Yil: one item per year.
 ''' </summary>
 Public Class ortcompareryil
-    Implements IEqualityComparer(Of itemort)
-
-    Public Overloads Function Equals(ByVal x As itemort, ByVal y As itemort) As Boolean Implements IEqualityComparer(Of itemort).Equals
-        Return x.Yil = y.Yil
-    End Function
-
-    Public Overloads Function GetHashCode(ByVal obj As itemort) As Integer Implements IEqualityComparer(Of itemort).GetHashCode
-        Return obj.Yil.GetHashCode()
-    End Function
-End Class
-
-Public Class topcompareryilay
-    Implements IEqualityComparer(Of itemtop)
-
-    Public Overloads Function Equals(ByVal x As itemtop, ByVal y As itemtop) As Boolean Implements IEqualityComparer(Of itemtop).Equals
-        Return x.Yilay = y.Yilay
-    End Function
-
-    Public Overloads Function GetHashCode(ByVal obj As itemtop) As Integer Implements IEqualityComparer(Of itemtop).GetHashCode
-        Return obj.Yilay.GetHashCode()
-    End Function
+    Inherits itemcomparer(Of itemort)
+    Public Sub New()
+        MyBase.New(Function(x) x.Yil)
+    End Sub
 End Class
 
 Public Class topcompareryil
-    Implements IEqualityComparer(Of itemtop)
-
-    Public Overloads Function Equals(ByVal x As itemtop, ByVal y As itemtop) As Boolean Implements IEqualityComparer(Of itemtop).Equals
-        Return x.Yil = y.Yil
-    End Function
-
-    Public Overloads Function GetHashCode(ByVal obj As itemtop) As Integer Implements IEqualityComparer(Of itemtop).GetHashCode
-        Return obj.Yil.GetHashCode()
-    End Function
+    Inherits itemcomparer(Of itemtop)
+    Public Sub New()
+        MyBase.New(Function(x) x.Yil)
+    End Sub
 End Class
