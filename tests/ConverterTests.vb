@@ -175,6 +175,52 @@ Public Class ConverterTests
     End Sub
 
     <Fact>
+    Public Sub ExportWithoutAveragesOrTotalsGivesEmptySheets()
+        Dim data As String = _folder & "readings.txt"
+        File.WriteAllLines(data, {"S", "C", "D", "N", "-", "|||A|B|", "|||u|v|", "|||1|2|", "01/01/2024|12:00|ANL|7|8|"})
+        Assert.Contains("Excel Saved", Run(data, "1", _folder, "00:42", "1", "1", "1"))
+        Using book As IWorkbook = WorkbookFactory.Create(_folder & "readings.xlsx")
+            Assert.Equal(AllSheets, SheetNames(book))
+            Assert.Equal("01/01/2024 12:00 7 8", Row(book.GetSheet("Daily Data"), 10))
+            Assert.Null(book.GetSheet("Annual Data").GetRow(9))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EmptyFieldsAreLeftOutOfExtremesMeansAndTotals()
+        Dim data As String = _folder & "gaps.txt"
+        File.WriteAllLines(data, {"S", "C", "D", "N", "-", "|||A|B|", "|||u|v|", "|||1|2|", "01/01/2024|12:00|ANL|7|8|",
+            "01/01/2024|23:59|ORT||2|", "02/01/2024|23:59|ORT|3|4|", "03/01/2024|23:59|ORT|5||", "01/02/2024|23:59|ORT||7|",
+            "01/01/2024|23:59|TOT||2|", "02/01/2024|23:59|TOT|3|4|", "01/02/2024|23:59|TOT||7|"})
+        Assert.Contains("Excel Saved", Run(data, "1", _folder, "00:42", "1", "1", "1"))
+        Using book As IWorkbook = WorkbookFactory.Create(_folder & "gaps.xlsx")
+            Dim monthly As ISheet = book.GetSheet("Monthly Data")
+            Assert.Equal("Date 02/01/2024 01/01/2024", Row(monthly, 45))
+            Assert.Equal("Min Average 3 2", Row(monthly, 47))
+            Assert.Equal("Max Average 5 4", Row(monthly, 50))
+            Dim annual As ISheet = book.GetSheet("Annual Data")
+            Assert.Equal("2024 01 4 3", Row(annual, 10))
+            Assert.Equal("2024 02 7", Row(annual, 11))
+            Assert.Equal("Min Average 4 3", Row(annual, 27))
+            Assert.Equal("Total 3 13", Row(book.GetSheet("Annual Discharge"), 31))
+            Assert.Equal({"7,1", "57,1"}, Charts(book.GetSheet("Annual Average Chart")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HeaderLinesWithLeadingFieldsAreNotData()
+        Dim data As String = _folder & "header.txt"
+        File.WriteAllLines(data, {"S", "C", "D", "N", "-", "d|t|T|A|B|", "d|t|T|u|v|", "d|t|T|1|2|",
+            "01/01/2024|12:00|ANL|7|8|", "01/01/2024|23:59|ORT|5|6|"})
+        Assert.Contains("Excel Saved", Run(data, "1", _folder, "00:42", "0", "0", "0"))
+        Using book As IWorkbook = WorkbookFactory.Create(_folder & "header.xlsx")
+            Dim daily As ISheet = book.GetSheet("Daily Data")
+            Assert.Equal("Date Time A B", Row(daily, 8))
+            Assert.Equal("01/01/2024 12:00 7 8", Row(daily, 10))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DischargeOnlyAtOneAndTheAnnualChartOnWhenLeftOut()
         Run(Example(), "1", _folder, "00:42", "2", "0")
         Using book As IWorkbook = WorkbookFactory.Create(_folder & "example.xlsx")

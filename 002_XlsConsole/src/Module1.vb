@@ -193,7 +193,8 @@ Module Module1
             End If
 
             If Not String.IsNullOrEmpty(OkunanVeri) Then
-                If OkunanVeri.IndexOf("|") > 0 Then
+                ' Data rows start after the eight header lines, whatever the header's first fields hold.
+                If OkunanVeri.IndexOf("|") > 0 And i > 7 Then
 
                     Dim Tarihi As Date
                     ' The date must be dd/MM/yyyy. If parsing fails, Tarihi keeps its default
@@ -394,7 +395,7 @@ Module Module1
         SayfaOzellikleri()
 
 
-        For a As ULong = 0 To alltarih.Count - 1
+        For a As Integer = 0 To alltarih.Count - 1
             Dim satirIteminTarihi = alltarih(a).Tarih
 
             Dim itemsatir = From ilist In alllist
@@ -405,14 +406,14 @@ Module Module1
             _toplamSigma += itemsatiradet
         Next
 
-        For i As UInteger = 0 To _toplamSigma - 1
+        For i As Integer = 0 To _toplamSigma - 1
             ' Template i starts at row offset 50*i. This must match the offsets used when writing
             ' rows below.
             TemplateGun(50 * i)
         Next
 
         _toplamCizelge = 0
-        For c As ULong = 0 To alltarih.Count - 1
+        For c As Integer = 0 To alltarih.Count - 1
             Dim cizelgeYil = alltarih(c).Tarih
             Dim itemsatirlar = From ilist In alllist
                        Where ilist.Tarih = cizelgeYil Select ilist
@@ -496,12 +497,12 @@ Module Module1
         SayfaOzellikleri()
 
 
-        For i As UInteger = 0 To allyilayorts.Count - 1
+        For i As Integer = 0 To allyilayorts.Count - 1
             TemplateAy(50 * i)
         Next
 
         _toplamCizelge = 0
-        For c As ULong = 0 To allyilayorts.Count - 1
+        For c As Integer = 0 To allyilayorts.Count - 1
             Dim cizelgeYil = allyilayorts(c).Yilay
             Dim itemsatirlar = From ilist In allortlist
                        Where ilist.Yilay = cizelgeYil Select ilist
@@ -515,8 +516,8 @@ Module Module1
                     Dim _s As UInteger : _s = s
                     ' This finds the highest value per channel among the month's average rows,
                     ' along with that row's time and date. When values tie, the earliest loaded
-                    ' row wins.
-                    Dim item = allortlist.Where(Function(x) x.Yilay = cizelgeYil).OrderByDescending(Function(x) x.Dizi(_s))
+                    ' row wins. Empty fields sort last.
+                    Dim item = allortlist.Where(Function(x) x.Yilay = cizelgeYil).OrderBy(Function(x) TypeOf x.Dizi(_s) Is String).ThenByDescending(Function(x) x.Dizi(_s))
                     arrsmax.Add(item(0).Dizi(s))
                     arrmaxsaat.Add(item(0).Saat.ToString("hh\:mm"))
                     arrmaxtarih.Add(item(0).Tarih.ToString("dd\/MM\/yyyy"))
@@ -532,7 +533,7 @@ Module Module1
             If itemsatirlar.Count > 0 Then
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim item = allortlist.Where(Function(x) x.Yilay = cizelgeYil).OrderBy(Function(x) x.Dizi(_s))
+                    Dim item = allortlist.Where(Function(x) x.Yilay = cizelgeYil).OrderBy(Function(x) TypeOf x.Dizi(_s) Is String).ThenBy(Function(x) x.Dizi(_s))
                     arrs.Add(item(0).Dizi(s))
                     arrsmin.Add(item(0).Saat.ToString("hh\:mm"))
                     arrmintarihi.Add(item(0).Tarih.ToString("dd\/MM\/yyyy"))
@@ -574,12 +575,12 @@ Module Module1
         SayfaOzellikleri()
 
 
-        For i As UInteger = 0 To allyilayorts.Count - 1
+        For i As Integer = 0 To allyilayorts.Count - 1
             TemplateYil(50 * i)
         Next
 
         _toplamCizelge = 0
-        For c As ULong = 0 To allyilayorts.Count - 1
+        For c As Integer = 0 To allyilayorts.Count - 1
 
             Dim cizelgeYil = allyilayorts(c).Yil
             ' ortcompareryilay reduces the year's rows to one item per month. That item supplies
@@ -597,13 +598,13 @@ Module Module1
 
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim ort As Double = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) CInt(x.Dizi(_s)))
-                    If String.IsNullOrEmpty(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) CInt(x.Dizi(_s)))) Then
+                    Dim ort As Double? = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?)))
+                    If IsNothing(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?)))) Then
                         arrsort.Add("")
                     Else
-                        ' This is one channel's mean over all of one month's rows. Rows holding 2,
-                        ' 4 and 9 give 5.
-                        arrsort.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) Convert.ToDecimal(x.Dizi(_s))))
+                        ' This is one channel's mean over the month's rows that hold a value for
+                        ' it; empty fields are left out. Rows holding 2, 4 and 9 give 5.
+                        arrsort.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?))))
                     End If
 
                 Next
@@ -625,7 +626,7 @@ Module Module1
             If itemsatirlar.Count > 0 Then
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim item = avortalamasatirlar.Where(Function(x) x.Yil = ortalamaYil).OrderByDescending(Function(x) x.Dizi(_s))
+                    Dim item = avortalamasatirlar.Where(Function(x) x.Yil = ortalamaYil).OrderBy(Function(x) TypeOf x.Dizi(_s) Is String).ThenByDescending(Function(x) x.Dizi(_s))
                     arrsmax.Add(item(0).Dizi(s))
                     ' The month of the highest mean is shown as MM/yyyy, which is the label for
                     ' that column.
@@ -641,7 +642,7 @@ Module Module1
             If itemsatirlar.Count > 0 Then
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim item = avortalamasatirlar.Where(Function(x) x.Yil = ortalamaYil).OrderBy(Function(x) x.Dizi(_s))
+                    Dim item = avortalamasatirlar.Where(Function(x) x.Yil = ortalamaYil).OrderBy(Function(x) TypeOf x.Dizi(_s) Is String).ThenBy(Function(x) x.Dizi(_s))
                     arrs.Add(item(0).Dizi(s))
                     arrmintarihi.Add(item(0).Yilay.ToString("MM\/yyyy"))
                 Next
@@ -685,12 +686,12 @@ Module Module1
         SayfaOzellikleri()
 
 
-        For i As UInteger = 0 To allyilayorts.Count - 1
+        For i As Integer = 0 To allyilayorts.Count - 1
             TemplateYilDisc(50 * i)
         Next
 
         _toplamCizelge = 0
-        For c As ULong = 0 To allyilayorts.Count - 1
+        For c As Integer = 0 To allyilayorts.Count - 1
 
             Dim cizelgeYil = allyilayorts(c).Yil
             Dim aylayListe = allortlist.Where(Function(x) x.Yil = cizelgeYil).Distinct(New topcompareryilay)
@@ -708,12 +709,12 @@ Module Module1
                     Dim _s As UInteger : _s = s
                     ' This is one channel's sum over a month's total rows. Values 1.5, 2 and 0.5
                     ' give 4.
-                    Dim top = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Sum(Function(x) Convert.ToDecimal(x.Dizi(_s)))
+                    Dim top = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Sum(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?)))
 
                     If String.IsNullOrEmpty(top) Then
                         arrssum.Add("")
                     Else
-                        arrssum.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Sum(Function(x) Convert.ToDecimal(x.Dizi(_s))))
+                        arrssum.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Sum(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?))))
                     End If
                 Next
 
@@ -816,12 +817,12 @@ Module Module1
         SayfaOzellikleri()
 
 
-        For i As UInteger = 0 To allyilayorts.Count - 1
+        For i As Integer = 0 To allyilayorts.Count - 1
             TemplateAyDisc(50 * i)
         Next
 
         _toplamCizelge = 0
-        For c As ULong = 0 To allyilayorts.Count - 1
+        For c As Integer = 0 To allyilayorts.Count - 1
             Dim cizelgeYil = allyilayorts(c).Yilay
             Dim itemsatirlar = From ilist In allortlist
                        Where ilist.Yilay = cizelgeYil Select ilist
@@ -834,7 +835,7 @@ Module Module1
             If itemsatirlar.Count > 0 Then
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim item = allortlist.Where(Function(x) x.Yilay = cizelgeYil).OrderByDescending(Function(x) x.Dizi(_s))
+                    Dim item = allortlist.Where(Function(x) x.Yilay = cizelgeYil).OrderBy(Function(x) TypeOf x.Dizi(_s) Is String).ThenByDescending(Function(x) x.Dizi(_s))
                     arrsmax.Add(item(0).Dizi(s))
                     arrmaxsaat.Add(item(0).Saat.ToString("hh\:mm"))
                     arrmaxtarih.Add(item(0).Tarih.ToString("dd\/MM\/yyyy"))
@@ -850,7 +851,7 @@ Module Module1
             If itemsatirlar.Count > 0 Then
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim item = allortlist.Where(Function(x) x.Yilay = cizelgeYil).OrderBy(Function(x) x.Dizi(_s))
+                    Dim item = allortlist.Where(Function(x) x.Yilay = cizelgeYil).OrderBy(Function(x) TypeOf x.Dizi(_s) Is String).ThenBy(Function(x) x.Dizi(_s))
                     arrs.Add(item(0).Dizi(s))
                     arrsmin.Add(item(0).Saat.ToString("hh\:mm"))
                     arrmintarihi.Add(item(0).Tarih.ToString("dd\/MM\/yyyy"))
@@ -891,7 +892,7 @@ Module Module1
 
         ' The number of blocks is years times kanalverileri entries. With 2 years and 3 entries,
         ' there are 6 blocks at 0, 50, ... 250, filled year by year, entry by entry.
-        For a As UInteger = 0 To allyilayorts.Count - 1
+        For a As Integer = 0 To allyilayorts.Count - 1
             For w As UInteger = 0 To kanalverileri.Count - 1
                 TemplateGrafik(_toplamSigma)
                 _toplamSigma = _toplamSigma + 50
@@ -899,7 +900,7 @@ Module Module1
         Next
 
         _toplamCizelge = 0
-        For c As ULong = 0 To allyilayorts.Count - 1
+        For c As Integer = 0 To allyilayorts.Count - 1
 
             Dim _yila As Date = allyilayorts(c).Yil
             Dim itemsatirlar = From ilist In allortlist
@@ -912,7 +913,8 @@ Module Module1
 
                 For s As UInteger = 0 To itemsatirlar.Count - 1
                     ' The date is formatted and parsed back, so only the day part reaches the
-                    ' chart.
+                    ' chart. An empty field draws no point.
+                    If TypeOf itemsatirlar(s).Dizi(w) Is String Then Continue For
                     arrdate.Add(Date.Parse(itemsatirlar(s).Tarih.ToString("dd\/MM\/yyyy").ToString))
                     arrval.Add(itemsatirlar(s).Dizi(w))
                 Next
@@ -946,7 +948,7 @@ Module Module1
         Sheetisim(XLS.XLS.YillikGrafik)
         SayfaOzellikleri()
 
-        For a As UInteger = 0 To allyilayorts.Count - 1
+        For a As Integer = 0 To allyilayorts.Count - 1
             For w As UInteger = 0 To kanalverileri.Count - 1
                 TemplateYilGrafik(_toplamSigma)
                 _toplamSigma = _toplamSigma + 50
@@ -954,7 +956,7 @@ Module Module1
         Next
 
         _toplamCizelge = 0
-        For c As ULong = 0 To allyilayorts.Count - 1
+        For c As Integer = 0 To allyilayorts.Count - 1
 
             Dim cizelgeYil = allyilayorts(c).Yil
             Dim aylayListe = allortlist.Where(Function(x) x.Yil = cizelgeYil).Distinct(New ortcompareryilay)
@@ -971,11 +973,11 @@ Module Module1
 
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim ort As Double = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) CInt(x.Dizi(_s)))
-                    If String.IsNullOrEmpty(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) CInt(x.Dizi(_s)))) Then
+                    Dim ort As Double? = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?)))
+                    If IsNothing(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?)))) Then
                         arrs.Add("")
                     Else
-                        arrs.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) Convert.ToDecimal(x.Dizi(_s))))
+                        arrs.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?))))
                     End If
 
                 Next
@@ -997,6 +999,8 @@ Module Module1
 
                 For s As UInteger = 0 To itemsatirlar.Count - 1
                     ' Parsing MM/yyyy back gives the first day of that month as the chart date.
+                    ' A month without values draws no point.
+                    If TypeOf itemsatirlar(s).Dizi(w) Is String Then Continue For
                     arrdate.Add(Date.Parse(itemsatirlar(s).Yilay.ToString("MM\/yyyy").ToString))
                     arrval.Add(itemsatirlar(s).Dizi(w))
                 Next
