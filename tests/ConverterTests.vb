@@ -19,6 +19,8 @@ Public Class ConverterTests
         Directory.CreateDirectory(_folder)
     End Sub
 
+    Private Shared ExitCode As Integer
+
     Private Shared Function Run(ParamArray args As String()) As String
         Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "XlsConsole.exe") & """ " & String.Join(" ", args.Select(Function(a) """" & a & """"))) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
@@ -26,6 +28,7 @@ Public Class ConverterTests
         Using p As Process = Process.Start(start)
             Dim output As String = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
+            ExitCode = p.ExitCode
             Return output
         End Using
     End Function
@@ -218,6 +221,13 @@ Public Class ConverterTests
             Assert.Equal("Date Time A B", Row(daily, 8))
             Assert.Equal("01/01/2024 12:00 7 8", Row(daily, 10))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub MissingSaveFolderEndsWithAFailureCode()
+        Dim output As String = Run(Example(), "1", _folder & "missing/", "00:42", "1", "0", "0")
+        Assert.DoesNotContain("Excel Saved", output)
+        Assert.Equal(1, ExitCode)
     End Sub
 
     <Fact>

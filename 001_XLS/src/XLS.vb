@@ -1139,9 +1139,11 @@ Public Class XLS
         XlsChart.ChartArea.PlotArea.BackColor = Color.White
 
         XlsChart.SaveImage(strm, ImageFormat.Png)
+        strm.Position = 0
 
-        ' Image.FromStream needs its stream kept open for as long as the image is in use. strm is
-        ' never closed in this method, so the picture stays readable until the book is saved.
+        ' Image.FromStream reads from the stream's position, rewound above, and needs its stream
+        ' kept open for as long as the image is in use. strm is never closed in this method, so the
+        ' picture stays readable until the book is saved.
         bmpm = Image.FromStream(strm)
 
         ' 1075 × 612 px is placed over a merged block of 76 + 76 + 10 × 92 = 1072 px by 34 × 17 =
@@ -1269,6 +1271,8 @@ Public Class XLS
 
         Catch ex As Exception
             Console.WriteLine(ex.Message)
+            ' No file was written, so the process ends with a failure code.
+            Environment.ExitCode = 1
         End Try
     End Sub
 
