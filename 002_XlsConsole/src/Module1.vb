@@ -130,6 +130,12 @@ Module Module1
 
     End Sub
     ''' <summary>
+    ''' A channel field's value; an empty field, stored as "", has none, so means and sums leave it out.
+    ''' </summary>
+    Private Function KanalDegeri(ByVal alan As Object) As Decimal?
+        Return If(TypeOf alan Is String, Nothing, CType(alan, Decimal?))
+    End Function
+    ''' <summary>
     ''' Loads every line of the export into the shared stores, then builds the sheets in a fixed
     ''' order and saves the workbook.
     ''' </summary>
@@ -598,13 +604,13 @@ Module Module1
 
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim ort As Double? = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?)))
-                    If IsNothing(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?)))) Then
+                    Dim ort As Double? = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s)))
+                    If IsNothing(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s)))) Then
                         arrsort.Add("")
                     Else
                         ' This is one channel's mean over the month's rows that hold a value for
                         ' it; empty fields are left out. Rows holding 2, 4 and 9 give 5.
-                        arrsort.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?))))
+                        arrsort.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s))))
                     End If
 
                 Next
@@ -709,12 +715,12 @@ Module Module1
                     Dim _s As UInteger : _s = s
                     ' This is one channel's sum over a month's total rows. Values 1.5, 2 and 0.5
                     ' give 4.
-                    Dim top = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Sum(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?)))
+                    Dim top = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Sum(Function(x) KanalDegeri(x.Dizi(_s)))
 
                     If String.IsNullOrEmpty(top) Then
                         arrssum.Add("")
                     Else
-                        arrssum.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Sum(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?))))
+                        arrssum.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Sum(Function(x) KanalDegeri(x.Dizi(_s))))
                     End If
                 Next
 
@@ -973,11 +979,11 @@ Module Module1
 
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim ort As Double? = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?)))
-                    If IsNothing(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?)))) Then
+                    Dim ort As Double? = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s)))
+                    If IsNothing(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s)))) Then
                         arrs.Add("")
                     Else
-                        arrs.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) If(TypeOf x.Dizi(_s) Is String, Nothing, CType(x.Dizi(_s), Decimal?))))
+                        arrs.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s))))
                     End If
 
                 Next
