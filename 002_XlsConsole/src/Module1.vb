@@ -1,19 +1,10 @@
 Imports System.IO
 Imports XLS.XLS
 Imports System.Threading
-Imports System.Text
 Imports System.Globalization
 Imports XLS
 
 Module Module1
-    Private Cc1 As String
-    Private Cc2 As String
-    Private Cc3 As String
-    Private Cc4 As String
-    Private Cc5 As String
-    Private Cc6 As String
-
-
     Private [lock] As New Object()
     <MTAThread>
     Sub Main(sArgs As String())
@@ -116,7 +107,6 @@ Module Module1
             XLS.SumTopData.itemtumsil()
 
 
-            Dim DosyaIcerigi() As String = File.ReadAllLines(in1)
 
             ' The chart flags go into SByte parameters, so a flag outside -128..127 throws
             ' OverflowException, which the handler below reports.
@@ -139,12 +129,10 @@ Module Module1
     ''' Loads every line of the export into the shared stores, then builds the sheets in a fixed
     ''' order and saves the workbook.
     ''' </summary>
-    Private Sub ProcessFile(ByVal inputFile As Object, ByVal AylikChart As SByte, ByVal YillikChart As SByte, ByVal DosyaSaat As TimeSpan, ByVal DoDischarge As Boolean)
+    Private Sub ProcessFile(ByVal inputFile As String, ByVal AylikChart As SByte, ByVal YillikChart As SByte, ByVal DosyaSaat As TimeSpan, ByVal DoDischarge As Boolean)
 
-        Dim DosyaIcerigi() As String = File.ReadAllLines(inputFile.ToString()) 'Dosya İçeriğini okuduk! 
+        Dim DosyaIcerigi() As String = File.ReadAllLines(inputFile) 'Dosya İçeriğini okuduk! 
         Dim OkunanVeri As String = String.Empty
-        Dim Kisivb As String = String.Empty
-        Dim Kisihtml As New StringBuilder()
 
 
         Dim kanalismi() As String
@@ -238,27 +226,27 @@ Module Module1
                     ' The type field picks the store: ANL and INS go to the readings, MIN and MAX
                     ' to the extremes, ORT and AVG to the averages, TOP and TOT to the totals. Any
                     ' other type is ignored.
-                    If OkunanVeri.Split("|")(2).ToString() = "ANL" Then
+                    If OkunanVeri.Split("|")(2) = "ANL" Then
 
                         XLS.AllData.ItemEkle(Tarihi, timespn, arrs, Aysonu, YilSonu)
 
                     Else
-                        If OkunanVeri.Split("|")(2).ToString() = "INS" Then
+                        If OkunanVeri.Split("|")(2) = "INS" Then
 
                             XLS.AllData.ItemEkle(Tarihi, timespn, arrs, Aysonu, YilSonu)
 
                         Else
-                            If OkunanVeri.Split("|")(2).ToString() = "MIN" Then
+                            If OkunanVeri.Split("|")(2) = "MIN" Then
 
                                 XLS.AllMinData.ItemEkle(Tarihi, timespn, arrs, Aysonu, YilSonu)
 
                             Else
-                                If OkunanVeri.Split("|")(2).ToString() = "MAX" Then
+                                If OkunanVeri.Split("|")(2) = "MAX" Then
 
                                     XLS.AllMaxData.ItemEkle(Tarihi, timespn, arrs, Aysonu, YilSonu)
 
                                 Else
-                                    If OkunanVeri.Split("|")(2).ToString() = "ORT" Then
+                                    If OkunanVeri.Split("|")(2) = "ORT" Then
                                         ' Averages and totals move forward again, which undoes the
                                         ' earlier shift. These rows keep the day they are stamped
                                         ' with.
@@ -270,7 +258,7 @@ Module Module1
                                         XLS.AllOrtData.ItemEkle(Tarihi, timespn, arrs, Aysonu, YilSonu)
 
                                     Else
-                                        If OkunanVeri.Split("|")(2).ToString() = "AVG" Then
+                                        If OkunanVeri.Split("|")(2) = "AVG" Then
                                             If timespn < DosyaSaat Then
                                                 Tarihi = Tarihi.AddDays(1)
                                                 Aysonu = New Date(Tarihi.Year, Tarihi.Month, 1)
@@ -279,7 +267,7 @@ Module Module1
                                             XLS.AllOrtData.ItemEkle(Tarihi, timespn, arrs, Aysonu, YilSonu)
 
                                         Else
-                                            If OkunanVeri.Split("|")(2).ToString() = "TOP" Then
+                                            If OkunanVeri.Split("|")(2) = "TOP" Then
                                                 If timespn < DosyaSaat Then
                                                     Tarihi = Tarihi.AddDays(1)
                                                     Aysonu = New Date(Tarihi.Year, Tarihi.Month, 1)
@@ -288,7 +276,7 @@ Module Module1
                                                 XLS.AllTopData.ItemEkle(Tarihi, timespn, arrs, Aysonu, YilSonu)
 
                                             Else
-                                                If OkunanVeri.Split("|")(2).ToString() = "TOT" Then
+                                                If OkunanVeri.Split("|")(2) = "TOT" Then
                                                     If timespn < DosyaSaat Then
                                                         Tarihi = Tarihi.AddDays(1)
                                                         Aysonu = New Date(Tarihi.Year, Tarihi.Month, 1)
@@ -496,7 +484,6 @@ Module Module1
 
         Dim allyilayorts As IEnumerable(Of itemort) = allortlist.Distinct(New ortcompareryilay)
         'Bütün yılay değerlerini listele!
-        Dim _toplamSigma As UInteger
         Dim _toplamCizelge As UInteger
 
         Sheetisim(sayfaAdi)
@@ -574,7 +561,6 @@ Module Module1
         Dim allortlist = AllOrtData.AllOrt
 
         Dim allyilayorts As IEnumerable(Of itemort) = allortlist.Distinct(New ortcompareryil)
-        Dim _toplamSigma As UInteger
         Dim _toplamCizelge As UInteger
 
         Sheetisim(sayfaAdi)
@@ -604,13 +590,13 @@ Module Module1
 
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim ort As Double? = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s)))
-                    If IsNothing(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s)))) Then
+                    Dim ort As Decimal? = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s)))
+                    If IsNothing(ort) Then
                         arrsort.Add("")
                     Else
                         ' This is one channel's mean over the month's rows that hold a value for
                         ' it; empty fields are left out. Rows holding 2, 4 and 9 give 5.
-                        arrsort.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s))))
+                        arrsort.Add(ort)
                     End If
 
                 Next
@@ -627,7 +613,6 @@ Module Module1
 
             Dim arrsmax As New ArrayList
             Dim arrmaxtarih As New ArrayList
-            Dim arrmaxsaat As New ArrayList
 
             If itemsatirlar.Count > 0 Then
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
@@ -643,7 +628,6 @@ Module Module1
 
             Dim arrs As New ArrayList
             Dim arrmintarihi As New ArrayList
-            Dim arrsmin As New ArrayList
 
             If itemsatirlar.Count > 0 Then
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
@@ -685,7 +669,6 @@ Module Module1
         Dim allortlist = AllTopData.AllTop
 
         Dim allyilayorts As IEnumerable(Of itemtop) = allortlist.Distinct(New topcompareryil)
-        Dim _toplamSigma As UInteger
         Dim _toplamCizelge As UInteger
 
         Sheetisim(sayfaAdi)
@@ -720,7 +703,7 @@ Module Module1
                     If String.IsNullOrEmpty(top) Then
                         arrssum.Add("")
                     Else
-                        arrssum.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Sum(Function(x) KanalDegeri(x.Dizi(_s))))
+                        arrssum.Add(top)
                     End If
                 Next
 
@@ -736,7 +719,6 @@ Module Module1
 
             Dim arrsmax As New ArrayList
             Dim arrmaxtarih As New ArrayList
-            Dim arrmaxsaat As New ArrayList
 
             If itemsatirlar.Count > 0 Then
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
@@ -750,7 +732,6 @@ Module Module1
 
             Dim arrs As New ArrayList
             Dim arrmintarihi As New ArrayList
-            Dim arrsmin As New ArrayList
 
             If itemsatirlar.Count > 0 Then
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
@@ -762,21 +743,19 @@ Module Module1
             End If
 
             Dim arrstop As New ArrayList
-            Dim arrtoptarihi As New ArrayList
             Dim arrtop As New ArrayList
 
 
             If itemsatirlar.Count > 0 Then
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim item = sumtoplamsatirlar.Where(Function(x) x.Yil = toplamYil).OrderBy(Function(x) x.Dizi(_s))
                     Dim topitem = sumtoplamsatirlar.Where(Function(x) x.Yil = toplamYil).Sum(Function(x) Convert.ToDecimal(x.Dizi(_s)))
                     If String.IsNullOrEmpty(topitem) Then
                         arrstop.Add("")
                     Else
                         ' The yearly total for a channel is the sum of its monthly sums. Its label
                         ' list gets a "" for each channel that has a total.
-                        arrstop.Add(sumtoplamsatirlar.Where(Function(x) x.Yil = toplamYil).Sum(Function(x) Convert.ToDecimal(x.Dizi(_s))))
+                        arrstop.Add(topitem)
                         arrtop.Add("")
                     End If
 
@@ -816,7 +795,6 @@ Module Module1
 
         Dim allyilayorts As IEnumerable(Of itemtop) = allortlist.Distinct(New topcompareryilay)
         'Bütün yılay değerlerini listele!
-        Dim _toplamSigma As UInteger
         Dim _toplamCizelge As UInteger
 
         Sheetisim(sayfaAdi)
@@ -921,7 +899,7 @@ Module Module1
                     ' The date is formatted and parsed back, so only the day part reaches the
                     ' chart. An empty field draws no point.
                     If TypeOf itemsatirlar(s).Dizi(w) Is String Then Continue For
-                    arrdate.Add(Date.Parse(itemsatirlar(s).Tarih.ToString("dd\/MM\/yyyy").ToString))
+                    arrdate.Add(Date.Parse(itemsatirlar(s).Tarih.ToString("dd\/MM\/yyyy")))
                     arrval.Add(itemsatirlar(s).Dizi(w))
                 Next
 
@@ -929,7 +907,7 @@ Module Module1
                 ' values.
                 GrafikSeriSil()
                 GrafikYukle(arrdate, arrval)
-                GrafikOlustur(_toplamCizelge * 50, kanalverileri(w).ToString, 1)
+                GrafikOlustur(_toplamCizelge * 50, kanalverileri(w), 1)
                 _toplamCizelge = _toplamCizelge + 1
 
             Next
@@ -979,11 +957,11 @@ Module Module1
 
                 For s As UInteger = 0 To allyilayorts(c).Dizi.Count - 1
                     Dim _s As UInteger : _s = s
-                    Dim ort As Double? = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s)))
-                    If IsNothing(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s)))) Then
+                    Dim ort As Decimal? = allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s)))
+                    If IsNothing(ort) Then
                         arrs.Add("")
                     Else
-                        arrs.Add(allortlist.Where(Function(x) x.Yilay = aylayListe(_k).Yilay).Average(Function(x) KanalDegeri(x.Dizi(_s))))
+                        arrs.Add(ort)
                     End If
 
                 Next
@@ -1007,13 +985,13 @@ Module Module1
                     ' Parsing MM/yyyy back gives the first day of that month as the chart date.
                     ' A month without values draws no point.
                     If TypeOf itemsatirlar(s).Dizi(w) Is String Then Continue For
-                    arrdate.Add(Date.Parse(itemsatirlar(s).Yilay.ToString("MM\/yyyy").ToString))
+                    arrdate.Add(Date.Parse(itemsatirlar(s).Yilay.ToString("MM\/yyyy")))
                     arrval.Add(itemsatirlar(s).Dizi(w))
                 Next
 
                 GrafikSeriSil()
                 GrafikYukle(arrdate, arrval)
-                GrafikOlustur(_toplamCizelge * 50, kanalverileri(w).ToString, 2)
+                GrafikOlustur(_toplamCizelge * 50, kanalverileri(w), 2)
 
                 _toplamCizelge = _toplamCizelge + 1
 
