@@ -19,14 +19,14 @@ Module Module1
         cltr.NumberFormat.PercentGroupSeparator = "."
         Thread.CurrentThread.CurrentCulture = cltr
 
-        Dim in1 As String = ""
-        Dim in2 As Integer = 1
-        Dim in3 As String = ""
-        Dim in4 As TimeSpan
-        Dim in5 As Integer = 1
-        Dim in6 As Integer = 1
-        Dim in7 As Integer = 1
-        Dim in5l As Boolean = False
+        Dim inputFile As String = ""
+        Dim ExcelTur As Integer = 1
+        Dim KayitYolu As String = ""
+        Dim DosyaSaat As TimeSpan
+        Dim Discharge As Integer = 1
+        Dim AylikChart As Integer = 1
+        Dim YillikChart As Integer = 1
+        Dim DoDischarge As Boolean = False
 
         ' With no arguments, only the expected argument order is printed.
         If sArgs.Length = 0 Then
@@ -46,31 +46,31 @@ Module Module1
                 Console.WriteLine("Parameters " + sArgs(i) + "!")
 
                 If i = 0 Then
-                    in1 = sArgs(i)
+                    inputFile = sArgs(i)
                 ElseIf i = 1 Then
-                    in2 = Convert.ToInt32(sArgs(i))
+                    ExcelTur = Convert.ToInt32(sArgs(i))
                 ElseIf i = 2 Then
-                    in3 = sArgs(i)
+                    KayitYolu = sArgs(i)
                 ElseIf i = 3 Then
                     ' The separator uses the invariant "g" format, such as "00:42". If parsing
-                    ' fails, in4 stays zero, so no reading is ever moved to the previous day.
-                    TimeSpan.TryParseExact(sArgs(i), "g", CultureInfo.InvariantCulture, in4)
+                    ' fails, DosyaSaat stays zero, so no reading is ever moved to the previous day.
+                    TimeSpan.TryParseExact(sArgs(i), "g", CultureInfo.InvariantCulture, DosyaSaat)
                 ElseIf i = 4 Then
-                    in5 = Convert.ToInt32(sArgs(i))
+                    Discharge = Convert.ToInt32(sArgs(i))
                     ' Only the value 1 turns discharge tables on. Any other number leaves them
                     ' off.
-                    If in5 = 1 Then in5l = True
+                    If Discharge = 1 Then DoDischarge = True
                 ElseIf i = 5 Then
-                    in6 = Convert.ToInt32(sArgs(i))
+                    AylikChart = Convert.ToInt32(sArgs(i))
                 ElseIf i = 6 Then
-                    in7 = Convert.ToInt32(sArgs(i))
+                    YillikChart = Convert.ToInt32(sArgs(i))
                 End If
             Next
         End If
 
         ' At least six arguments are required, so only the annual chart flag can be left out, and
-        ' it then defaults to on (in7 = 1).
-        If String.IsNullOrEmpty(in1) Or String.IsNullOrEmpty(in2) Or String.IsNullOrEmpty(in3) Or sArgs.Length < 6 Then
+        ' it then defaults to on (YillikChart = 1).
+        If String.IsNullOrEmpty(inputFile) Or String.IsNullOrEmpty(ExcelTur) Or String.IsNullOrEmpty(KayitYolu) Or sArgs.Length < 6 Then
             Console.WriteLine("")
             Console.WriteLine("Error Message : Wrong input data")
             Exit Sub
@@ -80,11 +80,11 @@ Module Module1
 
             ' The data path must be absolute, or Uri throws. The exception is caught below and
             ' only its message is printed.
-            Dim sourceUri As New Uri(in1)
+            Dim sourceUri As New Uri(inputFile)
             Dim DosyaAdi As String = System.IO.Path.GetFileName(sourceUri.LocalPath)
             Dim AlanAdi As String = System.IO.Path.GetFileNameWithoutExtension(DosyaAdi)
             Dim DosyaKlasor As String = System.IO.Path.GetDirectoryName(sourceUri.LocalPath)
-            Dim targetUri As New Uri(in3)
+            Dim targetUri As New Uri(KayitYolu)
 
             ' Only the directory part of the save argument is kept. "C:\Exports\" gives
             ' "C:\Exports", but "C:\Exports" gives "C:\".
@@ -95,7 +95,7 @@ Module Module1
             XLS.XLS.Dosyaismi(AlanAdi)
             XLS.XLS.KayitKlasoru(KayitKlasoru)
 
-            XLS.XLS.ExcelTuru(in2)
+            XLS.XLS.ExcelTuru(ExcelTur)
 
             ' The shared stores are emptied before loading, so rows from an earlier run are not
             ' mixed into this workbook.
@@ -110,7 +110,7 @@ Module Module1
 
             ' The chart flags go into SByte parameters, so a flag outside -128..127 throws
             ' OverflowException, which the handler below reports.
-            ProcessFile(in1, in6, in7, in4, in5l)
+            ProcessFile(inputFile, AylikChart, YillikChart, DosyaSaat, DoDischarge)
         Catch ex As Exception
             Console.WriteLine(ex.Message)
         End Try
