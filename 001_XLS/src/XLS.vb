@@ -178,7 +178,7 @@ Public Class XLS
     End Sub
 
     ''' <summary>
-    ''' Lays out one daily block starting at row satir:
+    ''' Lays out one daily block starting at row satir.
     ''' </summary>
     Public Shared Sub TemplateGun(ByVal satir As Long)
         Dim im As System.Drawing.Image = My.Resources.Resource1.akimlogo
@@ -314,7 +314,7 @@ Public Class XLS
             kanal = kanal + 1
         Next
 
-        ' Units must come in the same order as kalanismi names. A shorter array leaves the
+        ' Units must come in the same order as kanalismi names. A shorter array leaves the
         ' trailing channels without a unit row.
         Dim bir As SByte = 0
         For Each kanalbir As String In _kanalbirim
@@ -332,7 +332,7 @@ Public Class XLS
     End Sub
 
     ''' <summary>
-    ''' Same frame as TemplateGun, with different rows:
+    ''' Same frame as TemplateGun, with different rows.
     ''' </summary>
     Public Shared Sub TemplateAy(ByVal satir As Long)
         Dim im As System.Drawing.Image = My.Resources.Resource1.akimlogo
